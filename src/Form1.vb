@@ -259,7 +259,7 @@ Public Class Form1
                                                 ' quantity 2 that stores 13.5 per unit, rounded to
                                                 ' four places before dividing.
                                                 wartosc_rabatu_pozycji = Dokument_HA_.Pozycje(p).CenaT * Dokument_HA_.Pozycje(p).Ilosc - Dokument_HA_.Pozycje(p).CenaT * Dokument_HA_.Pozycje(p).Ilosc * 100.0 / WartoscTowary / 100.0 * WartoscRabatu
-                                                Pozycja_HA.CenaWWD = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc
+                                                Pozycja_HA.CenaT = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc
                                             Else
                                                 wartosc_rabatu_pozycji = Dokument_HA_.Pozycje(p).CenaWWD * Dokument_HA_.Pozycje(p).Ilosc - Dokument_HA_.Pozycje(p).CenaWWD * Dokument_HA_.Pozycje(p).Ilosc * 100.0 / WartoscTowary / 100.0 * WartoscRabatu
                                                 Pozycja_HA.CenaWWD = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc
@@ -408,7 +408,7 @@ Public Class Form1
                                 If Pozycja_HA.KodTowaru <> "Dostawa" Then
                                     If _Waluta_dokumentow.Trim.ToUpper = "" Or _Waluta_dokumentow.Trim.ToUpper = "PLN" Then
                                         wartosc_rabatu_pozycji = Dokument_HA_.Pozycje(p).CenaT * Dokument_HA_.Pozycje(p).Ilosc - Dokument_HA_.Pozycje(p).CenaT * Dokument_HA_.Pozycje(p).Ilosc * 100.0 / WartoscTowary / 100.0 * WartoscRabatu
-                                        Pozycja_HA.CenaWWD = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc
+                                        Pozycja_HA.CenaT = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc
                                     Else
                                         wartosc_rabatu_pozycji = Dokument_HA_.Pozycje(p).CenaWWD * Dokument_HA_.Pozycje(p).Ilosc - Dokument_HA_.Pozycje(p).CenaWWD * Dokument_HA_.Pozycje(p).Ilosc * 100.0 / WartoscTowary / 100.0 * WartoscRabatu
                                         Pozycja_HA.CenaWWD = Math.Round(wartosc_rabatu_pozycji, 4, MidpointRounding.AwayFromZero) / Dokument_HA_.Pozycje(p).Ilosc

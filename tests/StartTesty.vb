@@ -17,6 +17,8 @@ Public Class StartTesty
     Public Sub Zminimalizowane_okno_chowa_sie_w_zasobniku()
         UI(Sub()
                Forma.Show()
+               ' The window manager takes the window first: it gets the focus.
+               Czekaj(Function() Form.ActiveForm Is Forma)
                Assert.NotNull(Forma.NotifyIcon1.Icon)
                Forma.WindowState = FormWindowState.Minimized
                Assert.True(Czekaj(Function() Not Forma.ShowInTaskbar))

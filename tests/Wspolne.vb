@@ -71,7 +71,7 @@ Public MustInherit Class Wspolne
         UI(Sub() JK_Bibliotekax_4.Module_Form_Status._Form_Status?.Opis.Clear())
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         UI(Sub() JK_Import_RO_ETSY.My.MyProject.Forms.Form1 = Nothing)
         Directory.Delete(Katalog, True)
     End Sub

@@ -6,7 +6,7 @@ Public Module Module_JK_Funkcje
 
     ''' <summary>The text ending in the character (appended when missing).</summary>
     Public Function JK_LastChar(tekst As String, znak As String) As String
-        Return If(tekst.EndsWith(znak), tekst, tekst & znak)
+        Return If(tekst.EndsWith(znak, StringComparison.Ordinal), tekst, tekst & znak)
     End Function
 
     ''' <summary>Parses the "MM/dd/yyyy" text of a date.</summary>
@@ -16,7 +16,7 @@ Public Module Module_JK_Funkcje
 
     ''' <summary>Downloaded text ready to be saved as UTF-8: a leading byte-order mark dropped.</summary>
     Public Function JK_Konwertuj_Tekst_WIN_UTF8(tekst As String) As String
-        Return If(tekst.StartsWith(ChrW(&HFEFF)), tekst.Substring(1), tekst)
+        Return If(tekst.StartsWith(ChrW(&HFEFF), StringComparison.Ordinal), tekst.Substring(1), tekst)
     End Function
 
     ''' <summary>Encodes a value before it is stored (True); decoding is not part of this replacement.</summary>

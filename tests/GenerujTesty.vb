@@ -1,4 +1,5 @@
 Imports System.Data
+Imports System.Text.RegularExpressions
 Imports JK_Import_RO_ETSY
 
 ''' <summary>Job: generate RO documents in the ERP stand-in (Button_Zapisz).</summary>
@@ -78,6 +79,20 @@ Public Class GenerujTesty
         Assert.Equal("0", Dokument("4003")("TrN_Export"))
         Assert.Contains("usatwiam procedurę OSS, kraj: Niemcy (DE)", Log)
         Assert.Contains("Brak towaru w Optimie: BRAK", Log)
+    End Sub
+
+    <Fact>
+    Public Sub Platnik_z_NIP_jest_dodawany_raz_a_potem_znajdowany()
+        Dim plik As String = Zapisz_CSV("nip.csv", Naglowek, Wiersz("6001", "PUD-01", "10", "0", "1"), Wiersz("6002", "PUD-01", "10", "0", "1"))
+        UI(Sub()
+               Assert.True(Dekoduj(plik))
+               Dokumenty.ForEach(Sub(d) d.Platnik.Nip = "5260001234")
+               Assert.True(GenerujDokumenty_RO.Generuj_Dokumenty_RO1(Forma))
+           End Sub)
+        Assert.Equal({"5260001234", "5260001234"}, Tabela("Dokumenty").Select().Select(Function(r) r("TrN_Podmiot").ToString))
+        Assert.Equal({"5260001234", "5260001234"}, Tabela("Dokumenty").Select().Select(Function(r) r("TrN_Odbiorca").ToString))
+        Assert.Equal(1, Tabela("Kontrahenci").Select().Count(Function(r) r("Knt_Nip").ToString = "5260001234"))
+        Assert.Equal(1, Regex.Matches(Log, "dodaję kontrahenta").Count)
     End Sub
 
 End Class

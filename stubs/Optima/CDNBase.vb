@@ -122,13 +122,6 @@ Namespace CDNBase
             Return obiekt
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Sesja.Synchronizuj()
-                Return Tabela(Sesja.Dane, Nazwa).Rows.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Sesja.Synchronizuj()
             Dim lista As New List(Of Object)

@@ -76,7 +76,10 @@ Public Module JK_Module_Optima
         For Each pozycja As Dokument_HA_Class.Pozycja_HA In pozycje
             Dim towar As CDNTwrb1.Towar = Nothing
             For Each t As CDNTwrb1.Towar In sesja.CreateObject("CDN.Towary")
-                If t.Kod = pozycja.KodTowaru Then towar = t
+                If t.Kod = pozycja.KodTowaru Then
+                    towar = t
+                    Exit For
+                End If
             Next
             If towar Is Nothing Then
                 Form_Status_Dodaj_Opis("#C     Brak towaru w Optimie: " & pozycja.KodTowaru)

@@ -73,9 +73,10 @@ Public Module JK_Module_Optima
                                             forma As Form_Pusta, podziel_ponad_100 As Boolean, x As Boolean) As Boolean
         Dim wynik As Boolean = True
         Dim waluta_obca As Boolean = dokument.Waluta IsNot Nothing AndAlso dokument.Waluta.Symbol <> "PLN"
+        Dim towary As CDNTwrb1.Towary = sesja.CreateObject("CDN.Towary")
         For Each pozycja As Dokument_HA_Class.Pozycja_HA In pozycje
             Dim towar As CDNTwrb1.Towar = Nothing
-            For Each t As CDNTwrb1.Towar In sesja.CreateObject("CDN.Towary")
+            For Each t As CDNTwrb1.Towar In towary
                 If t.Kod = pozycja.KodTowaru Then
                     towar = t
                     Exit For

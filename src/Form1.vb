@@ -87,6 +87,9 @@ Public Class Form1
             GroupBox3.Enabled = True
         Catch ex As Exception
             Dim b = 0
+            JK_Powiedz(False)
+            GroupBox3.Enabled = True
+            JK_Module1._Bledy_Obsluga_Komunikatow_Catch("#CBłąd generowania dokumentów", ex)
         End Try
         ' Saving is disabled after every run, so the same loaded data cannot be generated twice
         ' without loading again.
@@ -517,7 +520,7 @@ Public Class Form1
             Dim xstream As Stream = xresp.GetResponseStream
             Dim zrecord As String = ""
             Using xplikistudium As New StreamReader(xstream)
-                While xplikistudium.Peek <> -1
+                While Not xplikistudium.EndOfStream
                     zrecord = xplikistudium.ReadLine
                     ' Keeps any listed name containing ".CSV" in any case, once each.
                     If InStr(zrecord.ToUpper, ".CSV") > 0 Then
@@ -568,6 +571,7 @@ Public Class Form1
                             xreqclient.RenameTo = "./" & Katalog_archwium & plik
 
                             Dim xrespclient As FtpWebResponse = CType(xreqclient.GetResponse(), FtpWebResponse)
+                            xrespclient.Close()
                             oo()
                         Else
                             oo()
@@ -595,7 +599,7 @@ Public Class Form1
                 Dim xstreami As Stream = xrespi.GetResponseStream
                 Dim zrecordi As String = ""
                 Using xplikistudium As New StreamReader(xstreami)
-                    While xplikistudium.Peek <> -1
+                    While Not xplikistudium.EndOfStream
                         zrecordi = xplikistudium.ReadLine
                         If InStr(zrecordi.ToUpper, ".CSV") > 0 Then
                             If Not lista_plikow_folder.Contains(zrecordi) Then
@@ -630,6 +634,7 @@ Public Class Form1
                         xreqclient.Method = WebRequestMethods.Ftp.DeleteFile
                         xreqclient.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
                         Dim xrespclient As FtpWebResponse = CType(xreqclient.GetResponse(), FtpWebResponse)
+                        xrespclient.Close()
                         oo()
                     End If
                 Next

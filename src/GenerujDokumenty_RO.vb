@@ -352,8 +352,8 @@ Module GenerujDokumenty_RO
                         End If
                         ' A foreign country code sets Export 6. If JK_Oddaj_Kraj_UE_Nazwa also
                         ' resolves the code to a non-empty name other than "PL", Export becomes 10
-                        ' and OSS is logged. This runs after the payer is chosen, so it overrides
-                        ' the value copied from a newly created contractor.
+                        ' and OSS is set (RozliczamPodatekWOSS) and logged. This runs after the payer
+                        ' is chosen, so it overrides the value copied from a newly created contractor.
                         If String.Concat(Dokument_PZ_HA.Platnik.Nip_Kraj, "").Trim <> "" And String.Concat(Dokument_PZ_HA.Platnik.Nip_Kraj, "").Trim <> "PL" Then
 
                             Faktura.PodNipKraj = Dokument_PZ_HA.Platnik.Nip_Kraj
@@ -364,6 +364,7 @@ Module GenerujDokumenty_RO
 
                             If Destination_Zagraniczna_Optima.Trim <> "PL" And Destination_Zagraniczna_Optima.Trim <> "" Then
                                 Faktura.Export = 10
+                                Faktura.RozliczamPodatekWOSS = 1
                                 Form_Status_Dodaj_Opis("   usatwiam procedurę OSS, kraj: " & Destination_Zagraniczna_Optima & " (" & Dokument_PZ_HA.Platnik.Nip_Kraj.Trim & ")", False, "", False, False)
                             End If
                         End If

@@ -74,9 +74,11 @@ Public Class GenerujTesty
         Assert.Equal({"4001", "4003"}, Tabela("Dokumenty").Select().Select(Function(r) r("TrN_NumerObcy").ToString))
         Dim d As DataRow = Dokument("4001")
         Assert.Equal("10", d("TrN_Export"))
+        Assert.Equal("1", d("TrN_RozliczamPodatekWOSS"))
         Assert.Equal("DE", d("TrN_PodNipKraj"))
         Assert.Equal("DE", d("TrN_OdbNipKraj"))
         Assert.Equal("0", Dokument("4003")("TrN_Export"))
+        Assert.Equal("0", Dokument("4003")("TrN_RozliczamPodatekWOSS"))
         Assert.Contains("usatwiam procedurę OSS, kraj: Niemcy (DE)", Log)
         Assert.Contains("Brak towaru w Optimie: BRAK", Log)
     End Sub

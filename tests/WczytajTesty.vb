@@ -38,7 +38,7 @@ Public Class WczytajTesty
 
     <Fact>
     Public Sub Tryby_rabatu_daja_cene_pozycji()
-        Dim plik As String = Zapisz_CSV("rabat.csv", Naglowek, Wiersz("2001", "PEN-16", "10.00", "6.00", "3"))
+        Dim plik As String = Zapisz_CSV("rabat.csv", Naglowek, Wiersz("2001", "PEN-16", "10.00", "6.00", "3"), Wiersz("2002", "PEN-16", "10.00", "6.00", "3"))
         UI(Sub()
                Ustaw("Rabat pomniejsza cenę towaru czy wartość towaru czy wartość zamówienia?", "cenę towaru")
                Assert.True(Dekoduj(plik))
@@ -48,11 +48,11 @@ Public Class WczytajTesty
                Assert.True(Dekoduj(plik))
                Assert.Equal(8.0, Dokumenty(0).Pozycje(0).CenaWWD)
 
-               ' In PLN the order's discount lands in CenaT.
+               ' In PLN the order's discount lands in CenaT, for an order followed by another and for the last.
                Ustaw("Rabat pomniejsza cenę towaru czy wartość towaru czy wartość zamówienia?", "wartość zamówienia")
                Ustaw("Waluta dokumentów", "PLN")
                Assert.True(Dekoduj(plik))
-               Assert.Equal(8.0, Dokumenty(0).Pozycje(0).CenaT)
+               Assert.Equal({8.0, 8.0}, Dokumenty.Select(Function(d) d.Pozycje(0).CenaT))
            End Sub)
     End Sub
 

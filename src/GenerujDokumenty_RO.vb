@@ -277,7 +277,7 @@ Module GenerujDokumenty_RO
                         ' The payer lookup has three steps. First by NIP, then the same value as
                         ' contractor code, and only then a new contractor. A failed Item lookup
                         ' raises an exception, which moves to the next step.
-                        If String.Concat(Dokument_PZ_HA.Platnik.Nip, "") <> "" Then
+                        If Dokument_PZ_HA.Platnik.Nip & "" <> "" Then
                             Try
                                 KontrahentPlatnik = Kontrahenci.Item("Knt_Nip = '" & Replace(Dokument_PZ_HA.Platnik.Nip, "'", "''") & "'")
                                 Faktura.Podmiot = KontrahentPlatnik
@@ -326,25 +326,25 @@ Module GenerujDokumenty_RO
                             Faktura.PodNazwa2 = Dokument_PZ_HA.Platnik.Nazwa2
                             Faktura.PodNazwa3 = Dokument_PZ_HA.Platnik.Nazwa3
 
-                            Faktura.PodAdres.Kraj = String.Concat(Dokument_PZ_HA.Platnik.Adres.Kraj, "")
-                            Faktura.PodAdres.Miasto = String.Concat(Dokument_PZ_HA.Platnik.Adres.Miasto, "")
-                            Faktura.PodAdres.KodPocztowy = String.Concat(Dokument_PZ_HA.Platnik.Adres.KodPocztowy, "")
-                            Faktura.PodAdres.Ulica = String.Concat(Dokument_PZ_HA.Platnik.Adres.Ulica, "")
-                            Faktura.PodAdres.Miasto = String.Concat(Dokument_PZ_HA.Platnik.Adres.Miasto, "")
+                            Faktura.PodAdres.Kraj = Dokument_PZ_HA.Platnik.Adres.Kraj & ""
+                            Faktura.PodAdres.Miasto = Dokument_PZ_HA.Platnik.Adres.Miasto & ""
+                            Faktura.PodAdres.KodPocztowy = Dokument_PZ_HA.Platnik.Adres.KodPocztowy & ""
+                            Faktura.PodAdres.Ulica = Dokument_PZ_HA.Platnik.Adres.Ulica & ""
+                            Faktura.PodAdres.Miasto = Dokument_PZ_HA.Platnik.Adres.Miasto & ""
                         End If
 
                         Destination_Zagraniczna_Optima = ""
                         ' Derives the payer's country code only when it is missing and the address
                         ' country is neither "POLSKA" nor "PL". The result is written back into
                         ' Dokument_PZ_HA.Platnik.
-                        If String.Concat(Dokument_PZ_HA.Platnik.Nip_Kraj, "").ToString.Trim = "" And _
-                            String.Concat(Dokument_PZ_HA.Platnik.Adres.Kraj, "").ToString.Trim <> "" And _
-                            String.Concat(Dokument_PZ_HA.Platnik.Adres.Kraj, "").ToString.Trim.ToUpper <> "POLSKA" And _
-                            String.Concat(Dokument_PZ_HA.Platnik.Adres.Kraj, "").ToString.Trim.ToUpper <> "PL" Then
+                        If (Dokument_PZ_HA.Platnik.Nip_Kraj & "").Trim = "" And _
+                            (Dokument_PZ_HA.Platnik.Adres.Kraj & "").Trim <> "" And _
+                            (Dokument_PZ_HA.Platnik.Adres.Kraj & "").Trim.ToUpper <> "POLSKA" And _
+                            (Dokument_PZ_HA.Platnik.Adres.Kraj & "").Trim.ToUpper <> "PL" Then
                             ' A value longer than 2 characters is passed to JK_Oddaj_Kraj_UE_ISO
                             ' as it is. A shorter one first goes through JK_Oddaj_Kraj_UE_Nazwa
                             ' and then back through JK_Oddaj_Kraj_UE_ISO.
-                            If String.Concat(Dokument_PZ_HA.Platnik.Adres.Kraj, "").ToString.Trim.Length > 2 Then
+                            If (Dokument_PZ_HA.Platnik.Adres.Kraj & "").Trim.Length > 2 Then
                                 Dokument_PZ_HA.Platnik.Nip_Kraj = JK_Bibliotekax_4.JK_NIP.JK_Oddaj_Kraj_UE_ISO(Dokument_PZ_HA.Platnik.Adres.Kraj.Trim.ToUpper)
                             Else
                                 Dokument_PZ_HA.Platnik.Nip_Kraj = JK_Bibliotekax_4.JK_NIP.JK_Oddaj_Kraj_UE_ISO(JK_Bibliotekax_4.JK_NIP.JK_Oddaj_Kraj_UE_Nazwa(Dokument_PZ_HA.Platnik.Adres.Kraj.Trim.ToUpper))
@@ -354,7 +354,7 @@ Module GenerujDokumenty_RO
                         ' resolves the code to a non-empty name other than "PL", Export becomes 10
                         ' and OSS is set (RozliczamPodatekWOSS) and logged. This runs after the payer
                         ' is chosen, so it overrides the value copied from a newly created contractor.
-                        If String.Concat(Dokument_PZ_HA.Platnik.Nip_Kraj, "").Trim <> "" And String.Concat(Dokument_PZ_HA.Platnik.Nip_Kraj, "").Trim <> "PL" Then
+                        If (Dokument_PZ_HA.Platnik.Nip_Kraj & "").Trim <> "" And (Dokument_PZ_HA.Platnik.Nip_Kraj & "").Trim <> "PL" Then
 
                             Faktura.PodNipKraj = Dokument_PZ_HA.Platnik.Nip_Kraj
                             Faktura.PodNumerNIP.NIPKraj = Dokument_PZ_HA.Platnik.Nip_Kraj
@@ -371,7 +371,7 @@ Module GenerujDokumenty_RO
 
                         ' The recipient is looked up by NIP only. If the lookup fails, the
                         ' one-time contractor is used and no new contractor is created.
-                        If String.Concat(Dokument_PZ_HA.Odbiorca.Nip, "") <> "" Then
+                        If Dokument_PZ_HA.Odbiorca.Nip & "" <> "" Then
                             Try
                                 KontrahentOdbiorca = Kontrahenci.Item("Knt_Nip = '" & Replace(Dokument_PZ_HA.Odbiorca.Nip, "'", "''") & "'")
                                 Faktura.Odbiorca = KontrahentOdbiorca
@@ -397,13 +397,13 @@ Module GenerujDokumenty_RO
                             Faktura.OdbNazwa2 = Dokument_PZ_HA.Odbiorca.Nazwa2
                             Faktura.OdbNazwa3 = Dokument_PZ_HA.Odbiorca.Nazwa3
 
-                            Faktura.OdbAdres.Kraj = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Kraj, "")
-                            Faktura.OdbAdres.Miasto = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Miasto, "")
-                            Faktura.OdbAdres.KodPocztowy = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.KodPocztowy, "")
-                            Faktura.OdbAdres.Ulica = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Ulica, "")
-                            Faktura.OdbAdres.Miasto = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Miasto, "")
+                            Faktura.OdbAdres.Kraj = Dokument_PZ_HA.Odbiorca.Adres.Kraj & ""
+                            Faktura.OdbAdres.Miasto = Dokument_PZ_HA.Odbiorca.Adres.Miasto & ""
+                            Faktura.OdbAdres.KodPocztowy = Dokument_PZ_HA.Odbiorca.Adres.KodPocztowy & ""
+                            Faktura.OdbAdres.Ulica = Dokument_PZ_HA.Odbiorca.Adres.Ulica & ""
+                            Faktura.OdbAdres.Miasto = Dokument_PZ_HA.Odbiorca.Adres.Miasto & ""
 
-                            Faktura.OdbNipE = String.Concat(Dokument_PZ_HA.Odbiorca.Nip, "")
+                            Faktura.OdbNipE = Dokument_PZ_HA.Odbiorca.Nip & ""
                             ' The recipient's NIP country is set only when the file's country maps
                             ' to a non-empty ISO code.
                             Dim kodKraj As String = JK_Bibliotekax_4.JK_NIP.JK_Oddaj_Kraj_UE_ISO(Faktura.OdbAdres.Kraj)
@@ -413,8 +413,8 @@ Module GenerujDokumenty_RO
                         ' Under OSS an empty recipient country falls back to the payer's country.
                         If Faktura.Export = 10 And Faktura.OdbNipKraj = "" Then Faktura.OdbNipKraj = Faktura.PodNipKraj
 
-                        Faktura.OdbTelefon = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Telefon, "")
-                        Faktura.OdbEmail = String.Concat(Dokument_PZ_HA.Odbiorca.Adres.Email, "")
+                        Faktura.OdbTelefon = Dokument_PZ_HA.Odbiorca.Adres.Telefon & ""
+                        Faktura.OdbEmail = Dokument_PZ_HA.Odbiorca.Adres.Email & ""
 
                         Form_Status_Dodaj_Opis("#S     Wybrany odbiorca: [" & Faktura.Podmiot.Akronim & "] " & Faktura.Podmiot.Nazwa1, False, "", False, False)
 

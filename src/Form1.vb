@@ -86,7 +86,6 @@ Public Class Form1
             JK_Powiedz(False)
             GroupBox3.Enabled = True
         Catch ex As Exception
-            Dim b = 0
             JK_Powiedz(False)
             GroupBox3.Enabled = True
             JK_Module1._Bledy_Obsluga_Komunikatow_Catch("#CBłąd generowania dokumentów", ex)
@@ -97,9 +96,6 @@ Public Class Form1
     End Sub
 
     Private Function Wczytaj_plik_CSV_ETSY() As Boolean
-        Dim Plik As String = ""
-        Dim kodowanie As Encoding = Encoding.GetEncoding(CodePage:=65001)
-
         OpenFileDialog1.Filter = "Plik CSV|*.csv"
         ' "*.csv" serves as the marker for no selection. If it is still there after the dialog,
         ' the user cancelled.
@@ -314,9 +310,9 @@ Public Class Form1
                             ' atrybuty nagłówka
                             For Each str_ In Dodatkowe_Atr
                                 If wiersz(CInt(str_)) <> "" Then
-                                    ' arrayHead is the same array as arrayListinput(0), so the
-                                    ' attribute code passed here is already upper-case.
-                                    Dodaj_Atr_Dok(Dokument_HA_, CType(arrayListinput(0), String())(CInt(str_)), wiersz(CInt(str_)), Dopisuj_atrybuty_dokumentow_do_opisu)
+                                    ' arrayHead was upper-cased above, so the attribute code
+                                    ' passed here is already upper-case.
+                                    Dodaj_Atr_Dok(Dokument_HA_, arrayHead(CInt(str_)), wiersz(CInt(str_)), Dopisuj_atrybuty_dokumentow_do_opisu)
                                 End If
                             Next
 
@@ -341,7 +337,7 @@ Public Class Form1
                         ' dane pozycji
                         Dim Pozycja_ As New JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class.Pozycja_HA
                         Pozycja_.Inicjuj_Wartosci()
-                        Pozycja_.KodTowaru = CStr(wiersz(_Kod_towaru_pozycja))
+                        Pozycja_.KodTowaru = wiersz(_Kod_towaru_pozycja)
                         If Rabat_pomniejsza_wartosc_zamówienia = False Then
                             If Rabat_pomniejsza_cene_towaru = True Then
                                 If _Waluta_dokumentow.Trim.ToUpper = "" Or _Waluta_dokumentow.Trim.ToUpper = "PLN" Then
@@ -377,7 +373,7 @@ Public Class Form1
                         ' atrybuty pozycji
                         For Each str_ In Dodatkowe_Atr_pozycji
                             If wiersz(CInt(str_)) <> "" Then
-                                Dodaj_Atr_Poz(Pozycja_, CType(arrayListinput(0), String())(CInt(str_)), wiersz(CInt(str_)))
+                                Dodaj_Atr_Poz(Pozycja_, arrayHead(CInt(str_)), wiersz(CInt(str_)))
                             End If
                         Next
 

@@ -210,7 +210,7 @@ Public Class Form1
                 ' dekodujemy dane
                 TSL_Status_Ustaw_Ikone(My.Resources.Resources.STOPY_16x16)
                 Dim WartoscRabatu As Double = 0
-                Dim WartoscBrutto As Double = 0
+                Dim IloscTowary As Double = 0
                 Dim WartoscTowary As Double = 0
                 Dim wartosc_rabatu_pozycji As Double = 0
                 Dim Pozycja_Dostawa As New JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class.Pozycja_HA
@@ -228,14 +228,14 @@ Public Class Form1
                             If pierwsza_pozycja_dokumentu = True Then  ' rozliczenie pozycji dotyczących poprzedniego dokumentu
                                 If Rabat_pomniejsza_wartosc_zamówienia = True Then
                                     ' ustalamy rabaty pozycji proporcjonalnie do wartości pozycji
-                                    WartoscBrutto = 0
+                                    IloscTowary = 0
                                     WartoscTowary = 0
                                     For Each Pozycja_HA As JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class.Pozycja_HA In Dokument_HA_.Pozycje
                                         ' The shipping line is recognised by the code "Dostawa"
                                         ' and kept out of the discount split. Any product with
                                         ' that code would be excluded too.
                                         If Pozycja_HA.KodTowaru <> "Dostawa" Then
-                                            WartoscBrutto += Pozycja_HA.Ilosc
+                                            IloscTowary += Pozycja_HA.Ilosc
                                             ' An empty currency or PLN fills CenaT; any other
                                             ' currency fills CenaWWD.
                                             If _Waluta_dokumentow.Trim.ToUpper = "" Or _Waluta_dokumentow.Trim.ToUpper = "PLN" Then
@@ -388,11 +388,11 @@ Public Class Form1
                     If pierwsza_pozycja_dokumentu = True Then  ' rozliczenie pozycji dotyczących poprzedniego dokumentu
                         If Rabat_pomniejsza_wartosc_zamówienia = True Then
                             ' ustalamy rabaty pozycji proporcjonalnie do wartości pozycji
-                            WartoscBrutto = 0
+                            IloscTowary = 0
                             WartoscTowary = 0
                             For Each Pozycja_HA As JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class.Pozycja_HA In Dokument_HA_.Pozycje
                                 If Pozycja_HA.KodTowaru <> "Dostawa" Then
-                                    WartoscBrutto += Pozycja_HA.Ilosc
+                                    IloscTowary += Pozycja_HA.Ilosc
                                     If _Waluta_dokumentow.Trim.ToUpper = "" Or _Waluta_dokumentow.Trim.ToUpper = "PLN" Then
                                         WartoscTowary += Pozycja_HA.Ilosc * Pozycja_HA.CenaT
                                     Else
@@ -501,23 +501,23 @@ Public Class Form1
             Dim ftp_haslo As String = Rejestr_Odczytaj("Hasło FTP").ToString.Trim
 
             ' "Tak" means active mode, so passive is switched off below.
-            Dim ftp_usepassive As Boolean = Rejestr_Odczytaj("FTP active <Tak/Nie>").ToString.Trim.ToUpper = "TAK"   ' if the functional is not passive, FTPserver does not let the second connection 
+            Dim ftp_active As Boolean = Rejestr_Odczytaj("FTP active <Tak/Nie>").ToString.Trim.ToUpper = "TAK"
             Dim ftp_Timeout As String = Rejestr_Odczytaj("FTP Timeout (ms)").ToString.Trim
             Dim lista_plikow As New List(Of String)
 
-            Dim XReqist As FtpWebRequest = CType(WebRequest.Create(New Uri(ftp_adres)), FtpWebRequest)
-            XReqist.UsePassive = Not ftp_usepassive
+            Dim xreq As FtpWebRequest = CType(WebRequest.Create(New Uri(ftp_adres)), FtpWebRequest)
+            xreq.UsePassive = Not ftp_active
             ' A non-numeric timeout throws here and the whole run is skipped, but the timer is
             ' still restarted.
-            XReqist.Timeout = CInt(ftp_Timeout)
-            XReqist.Method = WebRequestMethods.Ftp.ListDirectory
-            XReqist.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
-            Dim xresp As FtpWebResponse = CType(XReqist.GetResponse(), FtpWebResponse)
+            xreq.Timeout = CInt(ftp_Timeout)
+            xreq.Method = WebRequestMethods.Ftp.ListDirectory
+            xreq.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
+            Dim xresp As FtpWebResponse = CType(xreq.GetResponse(), FtpWebResponse)
             Dim xstream As Stream = xresp.GetResponseStream
             Dim zrecord As String = ""
-            Using xplikistudium As New StreamReader(xstream)
-                While Not xplikistudium.EndOfStream
-                    zrecord = xplikistudium.ReadLine
+            Using xreader As New StreamReader(xstream)
+                While Not xreader.EndOfStream
+                    zrecord = xreader.ReadLine
                     ' Keeps any listed name containing ".CSV" in any case, once each.
                     If InStr(zrecord.ToUpper, ".CSV") > 0 Then
                         If Not lista_plikow.Contains(zrecord) Then
@@ -533,21 +533,21 @@ Public Class Form1
                 If Not Sciezka_w_katalogu(katalog, plik) Then
                     Continue For
                 End If
-                Dim x As New WebClient
-                x.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
-                Dim fileData As Byte() = x.DownloadData(JK_LastChar(ftp_adres, "/") & plik)
+                Dim klient As New WebClient
+                klient.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
+                Dim fileData As Byte() = klient.DownloadData(JK_LastChar(ftp_adres, "/") & plik)
                 Dim plikTMP As String = Encoding.UTF8.GetString(fileData, 0, fileData.Length)
                 ' An empty file is neither imported nor archived, so it is listed again on the
                 ' next run.
                 If plikTMP.Trim <> "" Then
                     Dim utfEncoding As New UTF8Encoding()
-                    Dim z As StreamWriter
+                    Dim zapis As StreamWriter
                     ' Overwrites any local file with the same name.
-                    z = New StreamWriter(katalog & plik, False, utfEncoding)
+                    zapis = New StreamWriter(katalog & plik, False, utfEncoding)
                     plikTMP = JK_Konwertuj_Tekst_WIN_UTF8(plikTMP)
-                    z.Write(plikTMP)
-                    z.Flush()
-                    z.Close()
+                    zapis.Write(plikTMP)
+                    zapis.Flush()
+                    zapis.Close()
 
                     If Wczytaj_plik_CSV_ETSY_dekoduj_dane(katalog & plik) = True Then
                         GroupBox3.Enabled = False
@@ -558,8 +558,8 @@ Public Class Form1
                         ' generuj dokumenty handlowe
                         If GenerujDokumenty_RO.Generuj_Dokumenty_RO1(Me) = True Then
                             ' jeżeli obsługa plików jest właczona to przenosimy plik na serwerze z folderu do folderu Wczytane
-                            Dim client As Uri = New Uri(ftp_adres & plik)
-                            Dim xreqclient As FtpWebRequest = CType(WebRequest.Create(client), FtpWebRequest)
+                            Dim adres_pliku As Uri = New Uri(ftp_adres & plik)
+                            Dim xreqclient As FtpWebRequest = CType(WebRequest.Create(adres_pliku), FtpWebRequest)
                             xreqclient.Method = WebRequestMethods.Ftp.Rename
                             xreqclient.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
                             ' The archive name must end with "/". For example, "Wczytane/" gives
@@ -586,17 +586,17 @@ Public Class Form1
                 Dim lista_plikow_folder As New List(Of String)
 
                 ' Details are listed because the file date is needed for the age check.
-                Dim XReqisti As FtpWebRequest = CType(WebRequest.Create(New Uri(JK_LastChar(ftp_adres, "/") & JK_LastChar(Katalog_archwium, "/"))), FtpWebRequest)
-                XReqisti.UsePassive = Not ftp_usepassive
-                XReqisti.Timeout = CInt(ftp_Timeout)
-                XReqisti.Method = WebRequestMethods.Ftp.ListDirectoryDetails
-                XReqisti.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
-                Dim xrespi As FtpWebResponse = CType(XReqisti.GetResponse(), FtpWebResponse)
+                Dim xreqi As FtpWebRequest = CType(WebRequest.Create(New Uri(JK_LastChar(ftp_adres, "/") & JK_LastChar(Katalog_archwium, "/"))), FtpWebRequest)
+                xreqi.UsePassive = Not ftp_active
+                xreqi.Timeout = CInt(ftp_Timeout)
+                xreqi.Method = WebRequestMethods.Ftp.ListDirectoryDetails
+                xreqi.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
+                Dim xrespi As FtpWebResponse = CType(xreqi.GetResponse(), FtpWebResponse)
                 Dim xstreami As Stream = xrespi.GetResponseStream
                 Dim zrecordi As String = ""
-                Using xplikistudium As New StreamReader(xstreami)
-                    While Not xplikistudium.EndOfStream
-                        zrecordi = xplikistudium.ReadLine
+                Using xreader As New StreamReader(xstreami)
+                    While Not xreader.EndOfStream
+                        zrecordi = xreader.ReadLine
                         If InStr(zrecordi.ToUpper, ".CSV") > 0 Then
                             If Not lista_plikow_folder.Contains(zrecordi) Then
                                 lista_plikow_folder.Add(zrecordi)
@@ -625,8 +625,8 @@ Public Class Form1
                     If plikdata < Now.AddDays(-1 * CDbl(ile_dni.Trim)) Then
 
                         ' The file name comes from group 4 of the listing line.
-                        Dim client As Uri = New Uri(JK_LastChar(ftp_adres, "/") & JK_LastChar(Katalog_archwium, "/") & m.Groups(4).Value.Trim)
-                        Dim xreqclient As FtpWebRequest = CType(WebRequest.Create(client), FtpWebRequest)
+                        Dim adres_pliku As Uri = New Uri(JK_LastChar(ftp_adres, "/") & JK_LastChar(Katalog_archwium, "/") & m.Groups(4).Value.Trim)
+                        Dim xreqclient As FtpWebRequest = CType(WebRequest.Create(adres_pliku), FtpWebRequest)
                         xreqclient.Method = WebRequestMethods.Ftp.DeleteFile
                         xreqclient.Credentials = New NetworkCredential(ftp_user, ftp_haslo)
                         Dim xrespclient As FtpWebResponse = CType(xreqclient.GetResponse(), FtpWebResponse)
